@@ -1,0 +1,32 @@
+Imports System.IO
+Imports System.Windows.Markup
+Imports System.Windows.Controls
+Imports System.Windows.Documents
+Imports System.Xml
+
+''' <summary>
+''' 丰富的文本控件。用法与TextBox相似。
+''' </summary>
+Public Class RichEdit
+    Inherits System.Windows.Controls.RichTextBox
+
+    Public Overloads Property Text() As String
+        Get
+            ' This returns plain text with all formatting dropped.
+            Dim textRange As TextRange = New TextRange(Me.Document.ContentStart,
+                                                       Me.Document.ContentEnd)
+            Return textRange.Text
+        End Get
+        Set(ByVal value As String)
+            ' The value must be XAML markup with a FlowDocument root; plain text fails to parse.
+            Dim reader As XmlReader = XmlReader.Create(New StringReader(value))
+            Me.Document = CType(XamlReader.Load(reader), FlowDocument)
+        End Set
+    End Property
+
+    Public Sub Clear()
+        ' Removing every block leaves an empty document.
+        Document.Blocks.Clear()
+    End Sub
+
+End Class
