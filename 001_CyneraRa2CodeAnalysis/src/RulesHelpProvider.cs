@@ -2,7 +2,7 @@ using System.Collections.Generic;
 
 namespace Cynera.Ra2CodeAnalysis
 {
-    public partial class RulesHelpProvider : HelpDataProvider, IHelpProvider
+    public partial class RulesHelpProvider : WpfRa2YrEditXPCompactible.RulesHelpProvider, IHelpProvider
     {
         /// <summary>
         /// Lookup from a rules entry name to that entry's type.

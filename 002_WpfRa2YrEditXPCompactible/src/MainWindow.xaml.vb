@@ -403,7 +403,8 @@ Class MainWindow
                                 For i As Integer = 0 To tlen Step blocksize
                                     ' Each chunk is appended through the dispatcher, so the UI
                                     ' thread never takes the whole text in one assignment.
-                                    Dispatcher.BeginInvoke(Sub() tb.AppendText(Mid(str, i + 1, blocksize)))
+                                    Dim start = i + 1
+                                    Dispatcher.BeginInvoke(Sub() tb.AppendText(Mid(str, start, blocksize)))
                                     Thread.Sleep(1)
                                 Next
                                 Thread.Sleep(100)

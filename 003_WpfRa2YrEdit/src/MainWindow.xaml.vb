@@ -390,7 +390,7 @@ Partial Public Class MainWindow
     ''' 5000 and 10000, appending 5000, 5000 and 2000. When the length is an exact multiple, or the
     ''' text is empty, the last Mid returns an empty string and appends nothing.
     ''' </summary>
-    Private Sub LoadTxt(tb As TextBox, str As String, LoadedCallback As ThreadStart, Optional ByVal blocksize As Integer = 5000)
+    Private Sub LoadTxt(tb As TextBox, str As String, LoadedCallback As Action, Optional ByVal blocksize As Integer = 5000)
 
         tb.Text = ""
 
@@ -398,8 +398,9 @@ Partial Public Class MainWindow
                                 Dim sz As Integer = str.Length
                                 Dim bz As Integer = blocksize
                                 For i As Integer = 0 To sz Step bz
+                                    Dim start = i + 1
                                     Me.Dispatcher.BeginInvoke(Sub()
-                                                                  tb.AppendText(Mid(str, i + 1, blocksize))
+                                                                  tb.AppendText(Mid(str, start, blocksize))
                                                               End Sub)
                                     Thread.Sleep(1)
                                 Next
