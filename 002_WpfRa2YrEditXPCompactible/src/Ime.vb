@@ -6,6 +6,35 @@ Public Class Ime : Inherits ImeBase
     Private ReadOnly li As ListBox
     Private p As ToolTip
     Private b As TextBlock
+
+    Public Sub New(txb As TextBox, li As ListBox, provider As IHelpProvider, help As Func(Of String, Task(Of String)))
+        MyBase.New(provider, help)
+        Me.txb = txb
+        Me.li = li
+        b = New TextBlock
+        p = New ToolTip With {.Content = b, .PlacementTarget = li}
+        AddHandler li.MouseDoubleClick, Sub() PickSelected()
+        AddHandler li.KeyDown, Sub(sender As Object, e As Input.KeyEventArgs) If e.Key = Input.Key.Enter Then PickSelected()
+        AddHandler li.SelectionChanged, AddressOf li_SelectionChanged
+        AddHandler txb.LostFocus, AddressOf txb_LostFocus
+        AddHandler Window.GetWindow(txb).Unloaded, AddressOf parent_Closed
+        ListVisible = False
+    End Sub
+
+    Private Sub PickSelected()
+        If TypeOf li.SelectedItem Is ImeItem Then Pick(li.SelectedItem)
+    End Sub
+
+    ''' <summary>
+    ''' The help task is continued on the UI thread, never waited for.
+    ''' </summary>
+    Private Sub li_SelectionChanged(sender As Object, e As SelectionChangedEventArgs)
+        If Not TypeOf li.SelectedItem Is ImeItem Then Return
+        HelpFor(CType(li.SelectedItem, ImeItem).Word).ContinueWith(Sub(t)
+                                                                    b.Text = t.Result
+                                                                    p.IsOpen = True
+                                                                End Sub, TaskScheduler.FromCurrentSynchronizationContext)
+    End Sub
     ''' <summary>
     ''' Start is set before Length to select the range, and assigning SelectedText replaces that
     ''' range with Text, so a zero Length inserts at Start.

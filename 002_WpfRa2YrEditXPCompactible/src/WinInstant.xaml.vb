@@ -10,6 +10,8 @@ Imports System.Windows.Shapes
 Public Class WinInstant
 
     Private Sub Window_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
+        AddHandler MCOMM.EDingIns, AddressOf dingwo
+        AddHandler MCOMM.EDbgEnd, AddressOf Close
         AddHandler MCOMM.EDbgOut,
             Sub(Text As String, lefttext As String)
 
@@ -76,6 +78,11 @@ Public Class WinInstant
 
             End Sub
 
+    End Sub
+
+    Private Sub Window_Closed() Handles Me.Closed
+        RemoveHandler MCOMM.EDingIns, AddressOf dingwo
+        RemoveHandler MCOMM.EDbgEnd, AddressOf Close
     End Sub
 
     Private Sub dingwo(ding As Boolean)

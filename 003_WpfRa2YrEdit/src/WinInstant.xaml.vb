@@ -13,6 +13,8 @@ Public Class WinInstant
     End Sub
 
     Private Sub Window_Loaded(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles Me.Loaded
+        AddHandler MCOMM.EDingIns, AddressOf dingwo
+        AddHandler MCOMM.EDbgEnd, AddressOf Close
         AddHandler MCOMM.EDbgOut, Sub(Text As String, lefttext As String)
 
                                       ' LstInst may only be changed on the window's own thread, so
@@ -72,6 +74,11 @@ Public Class WinInstant
                                       Me.Left = My.Computer.Screen.WorkingArea.Width - Me.Width - 20
                                       Me.Top = 10
                                   End Sub
+    End Sub
+
+    Private Sub Window_Closed() Handles Me.Closed
+        RemoveHandler MCOMM.EDingIns, AddressOf dingwo
+        RemoveHandler MCOMM.EDbgEnd, AddressOf Close
     End Sub
 
     Private Sub dingwo(ByVal ding As Boolean)

@@ -11,6 +11,30 @@ Public Class Ime
     Private ReadOnly li As ListBox
     Private p As ToolTip
     Private b As TextBlock
+
+    Public Sub New(txb As TextBox, li As ListBox, provider As IHelpProvider, help As Func(Of String, Task(Of String)))
+        MyBase.New(provider, help)
+        Me.txb = txb
+        Me.li = li
+        b = New TextBlock
+        p = New ToolTip With {.Content = b, .PlacementTarget = li}
+        AddHandler li.MouseDoubleClick, Sub() PickSelected()
+        AddHandler li.KeyDown, Sub(sender As Object, e As Input.KeyEventArgs) If e.Key = Input.Key.Enter Then PickSelected()
+        AddHandler li.SelectionChanged, AddressOf ShowHelp
+        AddHandler txb.LostFocus, AddressOf HidePopup
+        AddHandler Window.GetWindow(txb).Closed, AddressOf HidePopupAndList
+        ListVisible = False
+    End Sub
+
+    Private Sub PickSelected()
+        If TypeOf li.SelectedItem Is ImeItem Then Pick(li.SelectedItem)
+    End Sub
+
+    Private Async Sub ShowHelp()
+        If Not TypeOf li.SelectedItem Is ImeItem Then Return
+        b.Text = Await HelpFor(CType(li.SelectedItem, ImeItem).Word)
+        p.IsOpen = True
+    End Sub
     ''' <summary>
     ''' The selection is set first, so assigning SelectedText replaces Length characters from Start.
     ''' A Length of 0 inserts Text at Start.
