@@ -5,9 +5,6 @@ Imports System.Globalization
 ''' </summary>
 Public Class HelpDataProvider
 
-    Public Sub New()
-    End Sub
-
     ''' <summary>
     ''' 按原样的键查两张表。没有帮助时返回String.Empty；类型已知时在vbCrLf后加上以“用法”开头的部分。
     ''' </summary>

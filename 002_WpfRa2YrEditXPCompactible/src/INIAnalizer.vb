@@ -7,7 +7,7 @@ Public Class INIAnalizer
     ''' 节、键、(值, 从1开始的行号)，按文件中的顺序。
     ''' </summary>
     Public ReadOnly Values As Dictionary(Of String, Dictionary(Of String, Tuple(Of String, Integer)))
-    Protected ReadOnly Lines As String()
+    Private ReadOnly Lines As String()
     Protected ReadOnly Comparer As StringComparer
     Private ReadOnly Faults As New List(Of INIAnalizeInfo)
     Private ReadOnly Warnings As New List(Of INIAnalizeInfo)
