@@ -21,34 +21,28 @@ Public Class HelpDataProvider
     ''' </summary>
     Public Function DeepAnalizeFormatUsage(code As String, name As String, analizer As INIAnalizer, compareText As Boolean) As String
         If analizer Is Nothing Then Return String.Empty
-        Dim cmp = If(compareText, StringComparison.OrdinalIgnoreCase, StringComparison.Ordinal)
-        Dim sec = analizer.Values.FirstOrDefault(Function(s) String.Equals(s.Key, code, cmp))
+        Dim cmp = If(compareText, StringComparer.OrdinalIgnoreCase, StringComparer.Ordinal)
+        ' Every value of each key name, over all sections, and the section names, gathered once.
+        Dim valuesOf = analizer.Values.Values.SelectMany(Function(s) s).ToLookup(Function(kv) kv.Key, Function(kv) kv.Value.Item1, cmp)
+        Dim sections As New HashSet(Of String)(analizer.Values.Keys, cmp)
+        Dim sec = analizer.Values.FirstOrDefault(Function(s) cmp.Equals(s.Key, code))
         If sec.Value IsNot Nothing Then
-            Return String.Join(vbCrLf, sec.Value.Keys.Select(Function(k) "Dim " & k & " As " & GuessType(ValuesOf(k, analizer, cmp), analizer, cmp)))
+            Return String.Join(vbCrLf, sec.Value.Keys.Select(Function(k) "Dim " & k & " As " & GuessType(valuesOf(k), sections)))
         End If
-        Dim vals = ValuesOf(code, analizer, cmp)
-        If vals.Count = 0 Then Return String.Empty
-        Return "Dim " & name & " As " & GuessType(vals, analizer, cmp)
+        If Not valuesOf.Contains(code) Then Return String.Empty
+        Return "Dim " & name & " As " & GuessType(valuesOf(code), sections)
     End Function
 
-    ''' <summary>
-    ''' 键在所有节中的值。
-    ''' </summary>
-    Private Shared Function ValuesOf(key As String, analizer As INIAnalizer, cmp As StringComparison) As List(Of String)
-        Return analizer.Values.Values.SelectMany(Function(s) s.Where(Function(kv) String.Equals(kv.Key, key, cmp))).Select(Function(kv) kv.Value.Item1).ToList
-    End Function
-
-    Private Shared Function GuessType(values As IEnumerable(Of String), analizer As INIAnalizer, cmp As StringComparison) As String
+    Private Shared Function GuessType(values As IEnumerable(Of String), sections As HashSet(Of String)) As String
         Dim vs = values.Where(Function(v) v.Length > 0).ToList
         If vs.Any(Function(v) v.Contains(",")) Then
-            Return "IEnumerable(Of " & GuessType(vs.SelectMany(Function(v) v.Split(","c).Select(Function(i) i.Trim)), analizer, cmp) & ")"
+            Return "IEnumerable(Of " & GuessType(vs.SelectMany(Function(v) v.Split(","c).Select(Function(i) i.Trim)), sections) & ")"
         End If
         If vs.Count = 0 Then Return "String"
         If vs.All(Function(v) {"yes", "no", "true", "false"}.Contains(v.ToLowerInvariant)) Then Return "Boolean"
         If vs.All(Function(v) Integer.TryParse(v, NumberStyles.Integer, CultureInfo.InvariantCulture, Nothing)) Then Return "Integer"
         If vs.All(Function(v) Single.TryParse(v, NumberStyles.Float, CultureInfo.InvariantCulture, Nothing)) Then Return "Single"
         If vs.All(Function(v) v.EndsWith("%")) Then Return "Percentage"
-        Dim sections As New HashSet(Of String)(analizer.Values.Keys, If(cmp = StringComparison.Ordinal, StringComparer.Ordinal, StringComparer.OrdinalIgnoreCase))
         If vs.All(Function(v) sections.Contains(v)) Then Return "ClassID"
         Return "String"
     End Function
