@@ -21,6 +21,10 @@ Public Class FindStr
         If e.OriginalSource Is Grid1 Then Me.DragMove()
     End Sub
 
+    Private Sub BtnClose_PreviewMouseLeftButtonDown() Handles BtnClose.PreviewMouseLeftButtonDown
+        Me.Close()
+    End Sub
+
     ''' <summary>
     ''' MainWindow answers with MCOMM.GotiniText, which raises EGotiniText.
     ''' </summary>

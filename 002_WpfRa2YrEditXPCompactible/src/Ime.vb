@@ -98,4 +98,7 @@ Public Class ImeItem
     Public Sub New(Wrd As String)
         Word = Wrd
     End Sub
+    Public Overrides Function ToString() As String
+        Return Word
+    End Function
 End Class

@@ -470,6 +470,7 @@ Class MainWindow
             SaveAllBase()
         ElseIf e.Key = Key.F And Keyboard.Modifiers = ModifierKeys.Control Then
             Dim w2 As New FindStr
+            w2.Owner = Me
             w2.Show()
         End If
     End Sub
@@ -531,6 +532,7 @@ Class MainWindow
 
     Private Sub W8btn13_PreviewMouseLeftButtonDown(sender As Object, e As Input.MouseButtonEventArgs) Handles W8btn13.PreviewMouseLeftButtonDown
         Dim w2 As New FindStr
+        w2.Owner = Me
         w2.Show()
     End Sub
 

@@ -480,6 +480,7 @@ Partial Public Class MainWindow
             SaveAllBase()
         ElseIf e.Key = Key.F And Keyboard.Modifiers = ModifierKeys.Control Then
             Dim FindStr As New FindStr
+            FindStr.Owner = Me
 
             FindStr.Show()
         End If
@@ -533,6 +534,7 @@ Partial Public Class MainWindow
 
     Private Sub W8btn13_PreviewMouseLeftButtonDown(sender As Object, e As MouseButtonEventArgs) Handles W8btn13.PreviewMouseLeftButtonDown
         Dim FindStr As New FindStr
+        FindStr.Owner = Me
         FindStr.Show()
     End Sub
 
