@@ -105,6 +105,12 @@ Public Class EditorTests
     End Sub
 
     <Fact>
+    Public Sub CodeBlock_ActiveUnlessCreatedInactive()
+        Assert.False(New WpfRa2YrEdit.CodeBlock("x", 0).NotActive)
+        Assert.True(New WpfRa2YrEdit.CodeBlock("x", 0, False).NotActive)
+    End Sub
+
+    <Fact>
     Public Sub ProjectFiles_WrittenAndReadBackInTheGivenCodePage()
         Dim path = IO.Path.GetTempFileName
         Try

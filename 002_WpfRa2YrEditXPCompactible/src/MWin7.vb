@@ -54,12 +54,12 @@ Module MWin7
             ' A near-transparent background lets the glass show through the client area.
             hwndSrc.CompositionTarget.BackgroundColor = Color.FromArgb(1, 0, 0, 0)
             Dim glassMargins As MARGINS = New MARGINS
-            ' A margin of -1 extends the glass over the whole client area; only the right side can
-            ' be overridden through Width.
-            glassMargins.cxLeftWidth = -1
+            ' A margin of -1 extends the glass over the whole client area; a given Width sets the
+            ' right side and the others to 0, so the glass is a strip of that width.
+            glassMargins.cxLeftWidth = If(Width.HasValue, 0, -1)
             glassMargins.cxRightWidth = If(Width, -1)
-            glassMargins.cyTopHeight = -1
-            glassMargins.cyBottomHeight = -1
+            glassMargins.cyTopHeight = If(Width.HasValue, 0, -1)
+            glassMargins.cyBottomHeight = If(Width.HasValue, 0, -1)
             ' Extend picks frame extension; otherwise blur-behind is used and the margins are
             ' ignored.
             If Extend Then

@@ -349,13 +349,14 @@ Class MainWindow
             ' Lines are split on CRLF only.
             Dim projlines As String() = Split(MCOMM.currentproj, vbCrLf)
             MCOMM.DbgOut("正在加载工程文件:" & OpenProject.FileName, "信息")
-            pc = 0
-            ' Each of the four LoadTxt calls runs this once from its worker thread. The first
-            ' three only count pc up; the call that finds pc already at 3 ends loading, re-enables
-            ' input and re-runs Ctab on the current tab. If the project names fewer than four
-            ' files, that last call never comes.
+            ' pc starts at 4 less the number of files the project names, so the last of their
+            ' callbacks brings it to 4 however many there are.
+            pc = 4 - projlines.Count(Function(s) {"ra2", "rules", "art", "ai"}.Contains(Split(Split(s, "'")(0), "=")(0)))
+            ' Each LoadTxt call runs this once from its worker thread and counts pc up; the call
+            ' that brings pc to 4 ends loading, re-enables input and re-runs Ctab on the current
+            ' tab.
             Dim pcb = Sub()
-                          If pc = 3 Then
+                          If Interlocked.Increment(pc) = 4 Then
                               MCOMM.DbgOut("已加载文本", "信息")
                               LoadComplete = True
                               UpdateRequired = True
@@ -363,8 +364,6 @@ Class MainWindow
                                                     IsHitTestVisible = True
                                                 End Sub)
                               Dispatcher.BeginInvoke(Sub() Ctab(curtab))
-                          Else
-                              Interlocked.Increment(pc)
                           End If
                       End Sub
             For Each s In projlines
@@ -383,9 +382,12 @@ Class MainWindow
                 End Select
 
             Next
+            ' A project that names no file gets no callback, so input comes back here.
+            If pc = 4 Then IsHitTestVisible = True
             MCOMM.DbgOut("加载中,请稍候:" & OpenProject.FileName, "信息")
         Catch
             MCOMM.DbgOut("无法加载工程:" & Err.Description & ",错误代码:" & CStr(Err.Number), "错误")
+            IsHitTestVisible = True
         End Try
     End Sub
     Private Sub projfileok() Handles OpenProject.FileOk
@@ -484,15 +486,13 @@ Class MainWindow
         ' Same four-callback count as in loadproject: only the fourth call restores input and
         ' re-checks the current tab.
         Dim pcb = Sub()
-                      If pc = 3 Then
+                      If Interlocked.Increment(pc) = 4 Then
                           MCOMM.DbgOut("已加载文本", "信息")
                           LoadComplete = True
                           Dispatcher.Invoke(Sub()
                                                 IsHitTestVisible = True
                                             End Sub)
                           Dispatcher.BeginInvoke(Sub() Ctab(curtab))
-                      Else
-                          Interlocked.Increment(pc)
                       End If
                   End Sub
         Dim rat As New Ra2IniClass(True, "")
@@ -566,9 +566,10 @@ Class MainWindow
             IsFinished = False
 
         End If
-        ' The text is read here on the UI thread because the worker thread below can't touch the
-        ' TextBox.
+        ' The text and the compare mode are read here on the UI thread because the worker thread
+        ' below can't touch the TextBox or the checkbox.
         Dim txt As String = TRu.Text
+        Dim cmpText As Boolean = CompareText.IsChecked
         Dim tx As String
         If curtab = MCOMM.Ra2TextTab.Rules Then
             InpRu.Reload(curana)
@@ -594,13 +595,13 @@ Class MainWindow
         Dim t = New Thread(Sub()
                                Dim chk As INIAnalizer
                                If curtab = MCOMM.Ra2TextTab.Rules Then
-                                   chk = New RulesAnalizer(tx, CompareText.IsChecked)
+                                   chk = New RulesAnalizer(tx, cmpText)
                                ElseIf curtab = MCOMM.Ra2TextTab.Ai Then
-                                   chk = New AIAnalizer(tx, currulesana, CompareText.IsChecked)
+                                   chk = New AIAnalizer(tx, currulesana, cmpText)
                                ElseIf curtab = MCOMM.Ra2TextTab.Art Then
-                                   chk = New ArtAnalizer(tx, currulesana, CompareText.IsChecked)
+                                   chk = New ArtAnalizer(tx, currulesana, cmpText)
                                Else
-                                   chk = New INIAnalizer(tx, CompareText.IsChecked)
+                                   chk = New INIAnalizer(tx, cmpText)
                                End If
                                Dim result = chk.Check
                                Dim errs As New List(Of INIAnalizeInfo)

@@ -18,9 +18,10 @@ Public Class RichEdit
             Return textRange.Text
         End Get
         Set(ByVal value As String)
-            ' The value must be XAML markup with a FlowDocument root; plain text fails to parse.
-            Dim reader As XmlReader = XmlReader.Create(New StringReader(value))
-            Me.Document = CType(XamlReader.Load(reader), FlowDocument)
+            ' The value is plain text, as the getter returns it.
+            Dim textRange As TextRange = New TextRange(Me.Document.ContentStart,
+                                                       Me.Document.ContentEnd)
+            textRange.Text = value
         End Set
     End Property
 

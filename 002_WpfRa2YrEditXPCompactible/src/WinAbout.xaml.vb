@@ -106,4 +106,8 @@ Partial Public Class WinAbout
         t1.Start()
         TxtAboutTitle.Text += My.Application.Info.ProductName + My.Application.Info.Version.ToString
     End Sub
+
+    Private Sub WinAbout_Closed(sender As Object, e As EventArgs) Handles Me.Closed
+        t1.Stop()
+    End Sub
 End Class

@@ -8,11 +8,14 @@ Imports System.Windows.Media
 Imports System.Windows.Shapes
 
 Public Class WinInstant
+    ' Kept so that Window_Closed can take the handlers off the shared events again.
+    Private dbgOutProc As MCOMM.EDbgOutEventHandler
+    Private dbgClsProc As MCOMM.EDbgClsEventHandler
 
     Private Sub Window_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
         AddHandler MCOMM.EDingIns, AddressOf dingwo
         AddHandler MCOMM.EDbgEnd, AddressOf Close
-        AddHandler MCOMM.EDbgOut,
+        dbgOutProc =
             Sub(Text As String, lefttext As String)
 
                 ' The event may be raised off the UI thread, so the item is built on the
@@ -56,33 +59,37 @@ Public Class WinInstant
 
                     End Sub))
 
-                AddHandler MCOMM.EDbgCls,
-                    Sub()
+            End Sub
+        AddHandler MCOMM.EDbgOut, dbgOutProc
 
-                        Me.Dispatcher.BeginInvoke(New Action(
-                        Sub()
+        dbgClsProc =
+            Sub()
 
-                            LstInst.Items.Clear()
+                Me.Dispatcher.BeginInvoke(New Action(
+                Sub()
 
-                        End Sub))
+                    LstInst.Items.Clear()
 
-                    End Sub
-
-
-                Me.Left = MCOMM.w1startpt.Left
-                Me.Top = MCOMM.w1startpt.Y + MCOMM.w1startpt.Height
-
-                ' Places the window 20 units from the right edge of the working area.
-                Me.Left = My.Computer.Screen.WorkingArea.Width - Me.Width - 20
-                Me.Top = 10
+                End Sub))
 
             End Sub
+        AddHandler MCOMM.EDbgCls, dbgClsProc
+
+
+        Me.Left = MCOMM.w1startpt.Left
+        Me.Top = MCOMM.w1startpt.Y + MCOMM.w1startpt.Height
+
+        ' Places the window 20 units from the right edge of the working area.
+        Me.Left = My.Computer.Screen.WorkingArea.Width - Me.Width - 20
+        Me.Top = 10
 
     End Sub
 
     Private Sub Window_Closed() Handles Me.Closed
         RemoveHandler MCOMM.EDingIns, AddressOf dingwo
         RemoveHandler MCOMM.EDbgEnd, AddressOf Close
+        RemoveHandler MCOMM.EDbgOut, dbgOutProc
+        RemoveHandler MCOMM.EDbgCls, dbgClsProc
     End Sub
 
     Private Sub dingwo(ding As Boolean)

@@ -13,7 +13,7 @@ Public Class CodeBlock
     Public Sub New(ts As String, offset As Single, Optional active As Boolean = True)
         Text = ts
         OffsetY = offset
-        NotActive = active
+        NotActive = Not active
     End Sub
     Public Sub New()
 

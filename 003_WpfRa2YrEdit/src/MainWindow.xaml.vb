@@ -325,19 +325,19 @@ Partial Public Class MainWindow
     End Sub
     Private Sub loadproject(path As String)
         Try
-            ' Input stays blocked until the fourth load callback turns hit testing back on.
+            ' Input stays blocked until the last load callback turns hit testing back on.
             Me.IsHitTestVisible = False
             MCOMM.currentproj = Clsini.ReadAllText(path, 0)
             Me.OpenProject.FileName = path
             Dim Lns As String() = Split(MCOMM.currentproj, vbCrLf)
 
             MCOMM.DbgOut("正在加载工程文件:" & Me.OpenProject.FileName, "信息")
-            Dim lcnt As Integer = 0
-            ' Completion runs only on the fourth callback: the first three calls raise lcnt from 0
-            ' to 3. The project must therefore name all four files (ra2, rules, art, ai), or the
-            ' window stays hit-test disabled and LoadComplete stays False.
+            ' lcnt starts at 4 less the number of files (ra2, rules, art, ai) the project names, and
+            ' every callback raises it by one, so completion runs on the callback that brings it to
+            ' 4, however many files there are.
+            Dim lcnt As Integer = 4 - Lns.Count(Function(l) {"ra2", "rules", "art", "ai"}.Contains(Split(Split(l, "'")(0), "=")(0)))
             Dim tmb As New Action(Sub()
-                                      If lcnt = 3 Then
+                                      If Interlocked.Increment(lcnt) = 4 Then
 
                                           MCOMM.DbgOut("已加载文本", "信息")
                                           Me.LoadComplete = True
@@ -348,8 +348,6 @@ Partial Public Class MainWindow
                                           Me.Dispatcher.Invoke(Sub() Me.IsHitTestVisible = True)
                                           Me.Dispatcher.BeginInvoke(Sub() Ctab(curtab))
 
-                                      Else
-                                          Interlocked.Increment(lcnt)
                                       End If
                                   End Sub)
             For Each Ln As String In Lns
@@ -369,12 +367,15 @@ Partial Public Class MainWindow
                         Me.LoadTxt(Me.Tai, Clsini.ReadAllText(Split(Split(Ln, "'")(0), "=")(1), 0), tmb)
                 End Select
             Next
+            ' A project that names no file gets no callback, so input comes back here.
+            If lcnt = 4 Then Me.IsHitTestVisible = True
 
             MCOMM.DbgOut("加载中,请稍候:" & Me.OpenProject.FileName, "信息")
 
 
         Catch
             MCOMM.DbgOut("无法加载工程:" & Err.Description & ",错误代码:" & Err.Number, "错误")
+            Me.IsHitTestVisible = True
         End Try
     End Sub
     Private Sub projfileok() Handles OpenProject.FileOk
@@ -499,7 +500,7 @@ Partial Public Class MainWindow
         Dim complete As Integer = 0
         ' Same four-callback counter as in loadproject: one call for each LoadTxt below.
         Dim tmb As New Action(Sub()
-                                  If complete = 3 Then
+                                  If Interlocked.Increment(complete) = 4 Then
 
 
                                       MCOMM.DbgOut("已加载文本", "信息")
@@ -508,8 +509,6 @@ Partial Public Class MainWindow
                                       Me.Dispatcher.Invoke(Sub() Me.IsHitTestVisible = True)
                                       Me.Dispatcher.BeginInvoke(Sub() Ctab(curtab))
 
-                                  Else
-                                      Interlocked.Increment(complete)
                                   End If
                               End Sub)
         Dim rcc As New Ra2IniClass(True, "")
@@ -639,9 +638,10 @@ Partial Public Class MainWindow
             Return
         End If
         IsFinished = False
-        ' The text is read here on the UI thread and handed to the worker thread as a plain
-        ' string.
+        ' The text and the compare mode are read here on the UI thread and handed to the worker
+        ' thread as plain values.
         Dim cktext As String
+        Dim cmp As Boolean = CompareText.IsChecked
         If curtab <> MCOMM.Ra2TextTab.Rules Then
             If curtab = MCOMM.Ra2TextTab.Ai Then
                 Await InpAI.Reload(curana)
@@ -674,15 +674,15 @@ Partial Public Class MainWindow
                                  Dim chk As INIAnalizer
                                  If Me.curtab <> MCOMM.Ra2TextTab.Rules Then
                                      If Me.curtab = MCOMM.Ra2TextTab.Ai Then
-                                         chk = New AIAnalizer(cktext, Me.currulesana, CompareText.IsChecked)
+                                         chk = New AIAnalizer(cktext, Me.currulesana, cmp)
                                      ElseIf curtab = MCOMM.Ra2TextTab.Art Then
-                                         chk = New ArtAnalizer(cktext, Me.currulesana, CompareText.IsChecked)
+                                         chk = New ArtAnalizer(cktext, Me.currulesana, cmp)
                                      Else
-                                         chk = New INIAnalizer(cktext, CompareText.IsChecked)
+                                         chk = New INIAnalizer(cktext, cmp)
                                      End If
                                  Else
 
-                                     chk = New RulesAnalizer(cktext, CompareText.IsChecked)
+                                     chk = New RulesAnalizer(cktext, cmp)
                                  End If
 
 

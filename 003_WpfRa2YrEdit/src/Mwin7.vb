@@ -57,12 +57,12 @@ Module MWin7
             ' WPF must not paint an opaque background, or it would cover the glass that DWM draws.
             mainWindowSrc.CompositionTarget.BackgroundColor = Media.Color.FromArgb(1, 0, 0, 0)
             Dim marg As New MARGINS
-            ' Negative margins extend the frame over the whole client area. Width replaces only
-            ' the right margin.
-            marg.cxLeftWidth = -1
+            ' Negative margins extend the frame over the whole client area. A given Width sets the
+            ' right margin and the others to 0, so the glass is a strip of that width.
+            marg.cxLeftWidth = If(Width.HasValue, 0, -1)
             marg.cxRightWidth = If(Width, -1)
-            marg.cyTopHeight = -1
-            marg.cyBottomHeight = -1
+            marg.cyTopHeight = If(Width.HasValue, 0, -1)
+            marg.cyBottomHeight = If(Width.HasValue, 0, -1)
             If Extend Then
                 DwmExtendFrameIntoClientArea(mainWindowSrc.Handle, marg)
             Else

@@ -8,14 +8,12 @@ Public Class RichEdit
     Inherits RichTextBox
 
     ''' <summary>
-    ''' Set expects XAML markup for a FlowDocument. Get returns plain text, so formatting is not
-    ''' kept.
+    ''' Set and Get both take plain text, so formatting is not kept.
     ''' </summary>
     Public Shadows Property Text As String
         Set(ByVal value As String)
-            Dim sr As New StringReader(value)
-            Dim xw As XmlReader = XmlReader.Create(sr)
-            Me.Document = XamlReader.Load(xw)
+            Dim tr As New TextRange(Document.ContentStart, Document.ContentEnd)
+            tr.Text = value
         End Set
         Get
             Return New TextRange(Document.ContentStart, Document.ContentEnd).Text

@@ -103,4 +103,8 @@ Public Class WinAbout
             .Text &= My.Application.Info.ProductName & My.Application.Info.Version.ToString
         End With
     End Sub
+
+    Private Sub WinAbout_Closed(sender As Object, e As EventArgs) Handles Me.Closed
+        t1.Stop()
+    End Sub
 End Class

@@ -4,6 +4,9 @@ Imports System.Windows.Media
 Imports System.Windows.Shapes
 
 Public Class WinInstant
+    ' Kept so that Window_Closed can take the handlers off the shared events again.
+    Private dbgOutProc As MCOMM.EDbgOutEventHandler
+    Private dbgClsProc As MCOMM.EDbgClsEventHandler
     Public Sub New()
         ' 此调用是设计器所必需的。
         InitializeComponent()
@@ -15,7 +18,7 @@ Public Class WinInstant
     Private Sub Window_Loaded(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles Me.Loaded
         AddHandler MCOMM.EDingIns, AddressOf dingwo
         AddHandler MCOMM.EDbgEnd, AddressOf Close
-        AddHandler MCOMM.EDbgOut, Sub(Text As String, lefttext As String)
+        dbgOutProc = Sub(Text As String, lefttext As String)
 
                                       ' LstInst may only be changed on the window's own thread, so
                                       ' the item is built and added through the dispatcher instead
@@ -64,21 +67,25 @@ Public Class WinInstant
                                                                     End If
                                                                     Me.LstInst.Items.Add(lvi)
                                                                 End Sub)
-                                      AddHandler MCOMM.EDbgCls, Sub()
-                                                                    Me.Dispatcher.BeginInvoke(Sub()
-                                                                                                  Me.LstInst.Items.Clear()
-                                                                                              End Sub)
-                                                                End Sub
-                                      Me.Left = MCOMM.w1startpt.Left
-                                      Me.Top = MCOMM.w1startpt.Y + MCOMM.w1startpt.Height
-                                      Me.Left = My.Computer.Screen.WorkingArea.Width - Me.Width - 20
-                                      Me.Top = 10
                                   End Sub
+        AddHandler MCOMM.EDbgOut, dbgOutProc
+        dbgClsProc = Sub()
+                         Me.Dispatcher.BeginInvoke(Sub()
+                                                       Me.LstInst.Items.Clear()
+                                                   End Sub)
+                     End Sub
+        AddHandler MCOMM.EDbgCls, dbgClsProc
+        Me.Left = MCOMM.w1startpt.Left
+        Me.Top = MCOMM.w1startpt.Y + MCOMM.w1startpt.Height
+        Me.Left = My.Computer.Screen.WorkingArea.Width - Me.Width - 20
+        Me.Top = 10
     End Sub
 
     Private Sub Window_Closed() Handles Me.Closed
         RemoveHandler MCOMM.EDingIns, AddressOf dingwo
         RemoveHandler MCOMM.EDbgEnd, AddressOf Close
+        RemoveHandler MCOMM.EDbgOut, dbgOutProc
+        RemoveHandler MCOMM.EDbgCls, dbgClsProc
     End Sub
 
     Private Sub dingwo(ByVal ding As Boolean)
