@@ -272,7 +272,7 @@ Partial Public Class MainWindow
         Me.DragMove()
     End Sub
 
-    Private Sub W8btn1_PreviewMouseLeftButtonDown(sender As Object, e As MouseButtonEventArgs) Handles W8btn1.PreviewMouseLeftButtonUp
+    Private Sub W8btn1_PreviewMouseLeftButtonUp(sender As Object, e As MouseButtonEventArgs) Handles W8btn1.PreviewMouseLeftButtonUp
         Me.Pop1.IsOpen = True
     End Sub
 
@@ -489,7 +489,7 @@ Partial Public Class MainWindow
 
     End Sub
 
-    Private Sub W8btn10_PreviewMouseLeftButtonUp(sender As Object, e As MouseButtonEventArgs) Handles W8btn10.PreviewMouseLeftButtonDown
+    Private Sub W8btn10_PreviewMouseLeftButtonDown(sender As Object, e As MouseButtonEventArgs) Handles W8btn10.PreviewMouseLeftButtonDown
 
         MCOMM.DbgOut("等待中", "信息")
         Me.IsHitTestVisible = False
@@ -520,13 +520,13 @@ Partial Public Class MainWindow
         Me.LoadTxt(Me.Tra, rcc.TrimLine(Me.Tra.Text), tmb)
     End Sub
 
-    Private Sub W8btn11_PreviewMouseLeftButtonUp() Handles W8btn11.PreviewMouseDown
+    Private Sub W8btn11_PreviewMouseDown() Handles W8btn11.PreviewMouseDown
         Dim rcc As New Ra2IniClass(True, Me.TRu.Text)
         Me.Ctab(MCOMM.Ra2TextTab.Rules)
         CheckFile(New RulesAnalizer(Me.TRu.Text, CompareText.IsChecked))
     End Sub
 
-    Private Sub W8btn12_PreviewMouseLeftButtond(sender As Object, e As MouseButtonEventArgs) Handles W8btn12.PreviewMouseLeftButtonDown
+    Private Sub W8btn12_PreviewMouseLeftButtonDown(sender As Object, e As MouseButtonEventArgs) Handles W8btn12.PreviewMouseLeftButtonDown
         Dim WA As New WinAbout
         WA.ShowDialog()
     End Sub
@@ -558,7 +558,7 @@ Partial Public Class MainWindow
         Me.Topmost = Not Me.Xj5checkbox5.IsChecked
     End Sub
 
-    Private Sub TRu_TextInput(sender As Object, e As TextCompositionEventArgs) Handles TRu.PreviewTextInput, Tar.PreviewTextInput, Tai.PreviewTextInput, Tra.PreviewTextInput
+    Private Sub TRu_PreviewTextInput(sender As Object, e As TextCompositionEventArgs) Handles TRu.PreviewTextInput, Tar.PreviewTextInput, Tai.PreviewTextInput, Tra.PreviewTextInput
 
         ' The timer is restarted only when it is idle, so the check fires one second after the
         ' first key of a burst; later keys do not push it back.
@@ -570,12 +570,12 @@ Partial Public Class MainWindow
         End If
     End Sub
 
-    Private Sub BtnChkArt_PreviewMouseLeftButtonUp(sender As Object, e As MouseButtonEventArgs) Handles BtnChkArt.PreviewMouseLeftButtonDown
+    Private Sub BtnChkArt_PreviewMouseLeftButtonDown(sender As Object, e As MouseButtonEventArgs) Handles BtnChkArt.PreviewMouseLeftButtonDown
         Me.Ctab(MCOMM.Ra2TextTab.Art)
         CheckFile(New ArtAnalizer(Me.Tar.Text, currulesana, CompareText.IsChecked))
     End Sub
 
-    Private Sub btnMin_click(sender As Object, e As MouseButtonEventArgs) Handles btnMin.PreviewMouseLeftButtonDown
+    Private Sub btnMin_PreviewMouseLeftButtonDown(sender As Object, e As MouseButtonEventArgs) Handles btnMin.PreviewMouseLeftButtonDown
         Try
             ' A minimize that is not allowed at this moment is ignored.
             Me.WindowState = WindowState.Minimized

@@ -108,7 +108,7 @@ Public Class w8btn
     ''' The brushes are copied only once, on Loaded, so changing EFillBrush or EFillBrush2 after
     ''' loading has no visible effect.
     ''' </summary>
-    Private Sub w8bth_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
+    Private Sub w8btn_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
         Me.D1.Background = EFillBrush2
         Me.G1.Background = EFillBrush
         Me.T1.FontSize = FontSize
@@ -117,14 +117,14 @@ Public Class w8btn
         Me.D1.Opacity = MouseLeaveOpacity
     End Sub
 
-    Private Sub w8bth_MouseEnter(sender As Object, e As MouseEventArgs) Handles Me.MouseEnter
+    Private Sub w8btn_MouseEnter(sender As Object, e As MouseEventArgs) Handles Me.MouseEnter
         danru(MouseLeaveOpacity)
     End Sub
-    Private Sub w8bth_MouseLeave(sender As Object, e As MouseEventArgs) Handles Me.MouseLeave
+    Private Sub w8btn_MouseLeave(sender As Object, e As MouseEventArgs) Handles Me.MouseLeave
         danchu(MouseLeaveOpacity)
     End Sub
 
-    Private Sub w8bth_PreviewMouseDown(sender As Object, e As MouseButtonEventArgs) Handles Me.PreviewMouseDown
+    Private Sub w8btn_PreviewMouseDown(sender As Object, e As MouseButtonEventArgs) Handles Me.PreviewMouseDown
         danchu(MouseDownOpacity)
     End Sub
     ''' <summary>
@@ -156,7 +156,7 @@ Public Class w8btn
     ''' <summary>
     ''' On release, the overlay fades back up from the pressed level.
     ''' </summary>
-    Private Sub w8bth_PreviewMouseUp(sender As Object, e As MouseButtonEventArgs) Handles Me.PreviewMouseUp
+    Private Sub w8btn_PreviewMouseUp(sender As Object, e As MouseButtonEventArgs) Handles Me.PreviewMouseUp
         danru(MouseDownOpacity)
     End Sub
 

@@ -294,7 +294,7 @@ Class MainWindow
         DragMove()
     End Sub
 
-    Private Sub W8btn1_PreviewMouseLeftButtonDown(sender As Object, e As Input.MouseButtonEventArgs) Handles W8btn1.PreviewMouseLeftButtonUp
+    Private Sub W8btn1_PreviewMouseLeftButtonUp(sender As Object, e As Input.MouseButtonEventArgs) Handles W8btn1.PreviewMouseLeftButtonUp
         Pop1.IsOpen = True
     End Sub
 
@@ -477,7 +477,7 @@ Class MainWindow
         End If
     End Sub
 
-    Private Sub W8btn10_PreviewMouseLeftButtonUp(sender As Object, e As Input.MouseButtonEventArgs) Handles W8btn10.PreviewMouseLeftButtonDown
+    Private Sub W8btn10_PreviewMouseLeftButtonDown(sender As Object, e As Input.MouseButtonEventArgs) Handles W8btn10.PreviewMouseLeftButtonDown
         MCOMM.DbgOut("等待中", "信息")
         IsHitTestVisible = False
         ErrorView.ItemsSource = Nothing
@@ -519,13 +519,13 @@ Class MainWindow
         End Try
     End Sub
 
-    Private Sub W8btn11_PreviewMouseLeftButtonUp() Handles W8btn11.PreviewMouseDown
+    Private Sub W8btn11_PreviewMouseDown() Handles W8btn11.PreviewMouseDown
         Dim rat As New Ra2IniClass(True, TRu.Text)
         Ctab(MCOMM.Ra2TextTab.Rules)
         CheckFile(New RulesAnalizer(TRu.Text, CompareText.IsChecked))
     End Sub
 
-    Private Sub W8btn12_PreviewMouseLeftButtond(sender As Object, e As Input.MouseButtonEventArgs) Handles W8btn12.PreviewMouseLeftButtonDown
+    Private Sub W8btn12_PreviewMouseLeftButtonDown(sender As Object, e As Input.MouseButtonEventArgs) Handles W8btn12.PreviewMouseLeftButtonDown
         Dim about As New WinAbout
         about.ShowDialog()
     End Sub
@@ -620,7 +620,7 @@ Class MainWindow
         LazyCheck.Stop()
 
     End Sub
-    Private Sub TRu_TextInput(sender As Object, e As TextCompositionEventArgs) Handles TRu.PreviewTextInput, Tar.PreviewTextInput, Tai.PreviewTextInput, Tra.PreviewTextInput
+    Private Sub TRu_PreviewTextInput(sender As Object, e As TextCompositionEventArgs) Handles TRu.PreviewTextInput, Tar.PreviewTextInput, Tai.PreviewTextInput, Tra.PreviewTextInput
         ' The timer is only started when idle; keys typed while it runs don't restart it, so the
         ' check fires one second after the first keystroke of a burst, not after the last one.
         If Xj5checkbox1.IsChecked AndAlso Not LazyCheck.IsEnabled Then
@@ -708,12 +708,12 @@ Class MainWindow
     End Sub
 
 
-    Private Sub BtnChkArt_PreviewMouseLeftButtonUp(sender As Object, e As Input.MouseButtonEventArgs) Handles BtnChkArt.PreviewMouseLeftButtonDown
+    Private Sub BtnChkArt_PreviewMouseLeftButtonDown(sender As Object, e As Input.MouseButtonEventArgs) Handles BtnChkArt.PreviewMouseLeftButtonDown
         Ctab(MCOMM.Ra2TextTab.Art)
         CheckFile(New ArtAnalizer(Tar.Text, currulesana, CompareText.IsChecked))
     End Sub
 
-    Private Sub btnMin_click(sender As Object, e As Input.MouseButtonEventArgs) Handles btnMin.PreviewMouseLeftButtonDown
+    Private Sub btnMin_PreviewMouseLeftButtonDown(sender As Object, e As Input.MouseButtonEventArgs) Handles btnMin.PreviewMouseLeftButtonDown
         Try
             WindowState = WindowState.Minimized
         Catch ex As InvalidOperationException

@@ -99,7 +99,7 @@ Partial Public Class w8btn
     End Property
 
 
-    Private Sub w8bth_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
+    Private Sub w8btn_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
         ' Brushes are applied only once at load; later changes to EFillBrush or EFillBrush2 don't
         ' show until the control loads again.
         Me.D1.Background = EFillBrush2
@@ -111,19 +111,19 @@ Partial Public Class w8btn
         Me.D1.Opacity = MouseLeaveOpacity
     End Sub
 
-    Private Sub w8bth_MouseEnter(sender As Object, e As Input.MouseEventArgs) Handles Me.MouseEnter
+    Private Sub w8btn_MouseEnter(sender As Object, e As Input.MouseEventArgs) Handles Me.MouseEnter
         ' Starts from the same value leaving ends on, so hovering causes no jump.
         danru(MouseLeaveOpacity)
     End Sub
 
-    Private Sub w8bth_MouseLeave(sender As Object, e As Input.MouseEventArgs) Handles Me.MouseLeave
+    Private Sub w8btn_MouseLeave(sender As Object, e As Input.MouseEventArgs) Handles Me.MouseLeave
         danchu(MouseLeaveOpacity)
     End Sub
     ''' <summary>
     ''' The preview event fires before T1 handles the press, so the fade runs even when the click
     ''' lands on the text.
     ''' </summary>
-    Private Sub w8bth_PreviewMouseDown(sender As Object, e As Input.MouseButtonEventArgs) Handles Me.PreviewMouseDown
+    Private Sub w8btn_PreviewMouseDown(sender As Object, e As Input.MouseButtonEventArgs) Handles Me.PreviewMouseDown
         danchu(MouseDownOpacity)
     End Sub
     Private Sub danru(from1 As Double)
@@ -142,7 +142,7 @@ Partial Public Class w8btn
         da1.Duration = New Duration(New TimeSpan(0, 0, 0, 0, Me.渐变时间毫秒))
         Me.D1.BeginAnimation(OpacityProperty, da1)
     End Sub
-    Private Sub w8bth_PreviewMouseUp(sender As Object, e As Input.MouseButtonEventArgs) Handles Me.PreviewMouseUp
+    Private Sub w8btn_PreviewMouseUp(sender As Object, e As Input.MouseButtonEventArgs) Handles Me.PreviewMouseUp
         ' Rises from the press opacity back to the hover opacity.
         danru(MouseDownOpacity)
     End Sub
