@@ -669,7 +669,7 @@ Partial Public Class MainWindow
 
         End If
 
-        Dim T1 As New Thread(Sub()
+        Dim t As New Thread(Sub()
 
                                  Dim chk As INIAnalizer
                                  If Me.curtab <> MCOMM.Ra2TextTab.Rules Then
@@ -698,7 +698,7 @@ Partial Public Class MainWindow
                                  End SyncLock
 
                              End Sub)
-        T1.Start()
+        t.Start()
         ' Stopped after every started check, so the next key press can start the timer again.
         Me.LazyCheck.Stop()
     End Sub

@@ -10,7 +10,7 @@ Public Class WinAbout
     ''' These values carry over between ticks, so movement and rotation build up for as long as the
     ''' window stays open.
     ''' </summary>
-    Dim trasslate1 As New Vector3D With {.X = 0, .Y = 0, .Z = 0}
+    Dim translate1 As New Vector3D With {.X = 0, .Y = 0, .Z = 0}
     Dim axis1 As New Vector3D With {.X = 0.5, .Y = 0.5, .Z = 0.5}
     Dim angle1 As Double
     ''' <summary>
@@ -32,37 +32,37 @@ Public Class WinAbout
     End Sub
 
     Private Sub t1_tick() Handles t1.Tick
-        Dim tr1 As New TranslateTransform3D(trasslate1)
+        Dim tr1 As New TranslateTransform3D(translate1)
         Dim rt1 As New RotateTransform3D(New AxisAngleRotation3D(axis1, angle1), New Point3D(0, 0, 0))
         ' Keys are polled on each tick, so holding a key keeps moving the box.
         If Keyboard.PrimaryDevice.IsKeyDown(Key.A) Then
-            trasslate1.Z -= 0.1
-            tr1 = New TranslateTransform3D(trasslate1)
+            translate1.Z -= 0.1
+            tr1 = New TranslateTransform3D(translate1)
         End If
 
         If Keyboard.PrimaryDevice.IsKeyDown(Key.D) Then
-            trasslate1.Z += 0.1
-            tr1 = New TranslateTransform3D(trasslate1)
+            translate1.Z += 0.1
+            tr1 = New TranslateTransform3D(translate1)
         End If
 
         If Keyboard.PrimaryDevice.IsKeyDown(Key.W) Then
-            trasslate1.Y += 0.1
-            tr1 = New TranslateTransform3D(trasslate1)
+            translate1.Y += 0.1
+            tr1 = New TranslateTransform3D(translate1)
         End If
 
         If Keyboard.PrimaryDevice.IsKeyDown(Key.S) Then
-            trasslate1.Y -= 0.1
-            tr1 = New TranslateTransform3D(trasslate1)
+            translate1.Y -= 0.1
+            tr1 = New TranslateTransform3D(translate1)
         End If
 
         If Keyboard.PrimaryDevice.IsKeyDown(Key.Q) Then
-            trasslate1.X += 0.1
-            tr1 = New TranslateTransform3D(trasslate1)
+            translate1.X += 0.1
+            tr1 = New TranslateTransform3D(translate1)
         End If
 
         If Keyboard.PrimaryDevice.IsKeyDown(Key.E) Then
-            trasslate1.X -= 0.1
-            tr1 = New TranslateTransform3D(trasslate1)
+            translate1.X -= 0.1
+            tr1 = New TranslateTransform3D(translate1)
         End If
 
 

@@ -6,14 +6,14 @@ Imports System.Windows.Input
 Partial Public Class WinAbout
 
 
-    Dim trasslate1 As Vector3D
+    Dim translate1 As Vector3D
     Dim axis1 As Vector3D
     Dim angle1 As Double
     Public Sub New()
-        trasslate1 = New Vector3D
-        trasslate1.X = 0
-        trasslate1.Y = 0
-        trasslate1.Z = 0
+        translate1 = New Vector3D
+        translate1.X = 0
+        translate1.Y = 0
+        translate1.Z = 0
 
         axis1 = New Vector3D
         axis1.X = 0.5
@@ -39,37 +39,37 @@ Partial Public Class WinAbout
     Private Sub t1_tick() Handles t1.Tick
 
         ' Built from the stored state so the box keeps its last pose when no input is held.
-        Dim tsfm1 As New TranslateTransform3D(trasslate1)
+        Dim tsfm1 As New TranslateTransform3D(translate1)
         Dim rtfm1 As New RotateTransform3D(New AxisAngleRotation3D(axis1, angle1), New Point3D(0, 0, 0))
 
         ' Keys are polled on each tick rather than handled as events, so several held keys combine
         ' and opposite keys cancel.
         If Keyboard.PrimaryDevice.IsKeyDown(Key.A) Then
-            trasslate1.Z -= 0.1
-            tsfm1 = New TranslateTransform3D(trasslate1)
+            translate1.Z -= 0.1
+            tsfm1 = New TranslateTransform3D(translate1)
         End If
 
 
         If Keyboard.PrimaryDevice.IsKeyDown(Key.D) Then
-            trasslate1.Z += 0.1
-            tsfm1 = New TranslateTransform3D(trasslate1)
+            translate1.Z += 0.1
+            tsfm1 = New TranslateTransform3D(translate1)
         End If
 
         If Keyboard.PrimaryDevice.IsKeyDown(Key.W) Then
-            trasslate1.Y += 0.1
-            tsfm1 = New TranslateTransform3D(trasslate1)
+            translate1.Y += 0.1
+            tsfm1 = New TranslateTransform3D(translate1)
         End If
         If Keyboard.PrimaryDevice.IsKeyDown(Key.S) Then
-            trasslate1.Y -= 0.1
-            tsfm1 = New TranslateTransform3D(trasslate1)
+            translate1.Y -= 0.1
+            tsfm1 = New TranslateTransform3D(translate1)
         End If
         If Keyboard.PrimaryDevice.IsKeyDown(Key.Q) Then
-            trasslate1.X += 0.1
-            tsfm1 = New TranslateTransform3D(trasslate1)
+            translate1.X += 0.1
+            tsfm1 = New TranslateTransform3D(translate1)
         End If
         If Keyboard.PrimaryDevice.IsKeyDown(Key.E) Then
-            trasslate1.X -= 0.1
-            tsfm1 = New TranslateTransform3D(trasslate1)
+            translate1.X -= 0.1
+            tsfm1 = New TranslateTransform3D(translate1)
         End If
 
         ' Left takes precedence; the axis drifts by 0.1 per component each tick, so after 5 ticks

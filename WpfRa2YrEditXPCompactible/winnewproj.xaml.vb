@@ -131,15 +131,15 @@ Partial Public Class Winnewproj
             If Tpr.Text.Length = 0 Then MCOMM.DbgOut("无法新建工程:项目路径未选择", "错误")
             ' Overwrites any existing file at this path and writes in the system ANSI code page.
             ' An empty path makes this constructor throw, which lands in the Catch below.
-            Dim proojj As New StreamWriter(Tpr.Text, False, System.Text.Encoding.Default)
+            Dim streamer As New StreamWriter(Tpr.Text, False, System.Text.Encoding.Default)
             ' The project file is four key=value lines in the order ra2, rules, art, ai. An empty
             ' text box still writes its key with an empty value.
-            proojj.WriteLine("ra2=" & Tra.Text)
-            proojj.WriteLine("rules=" & Tru.Text)
-            proojj.WriteLine("art=" & Tar.Text)
-            proojj.WriteLine("ai=" & Tai.Text)
+            streamer.WriteLine("ra2=" & Tra.Text)
+            streamer.WriteLine("rules=" & Tru.Text)
+            streamer.WriteLine("art=" & Tar.Text)
+            streamer.WriteLine("ai=" & Tai.Text)
             ' Closing flushes the file, so LoadProj below reads the full content.
-            proojj.Close()
+            streamer.Close()
             MCOMM.DbgOut("工程建立完毕", "信息")
             ' Loading happens before the window closes, so if it throws, the error is logged and
             ' the dialog stays open.
