@@ -148,14 +148,14 @@ Partial Public Class MainWindow
     ''' </summary>
     Private Sub GetiniTextProc(idx As Integer)
         Select Case idx
-            Case 0
+            Case MCOMM.Ra2TextTab.Rules
                 MCOMM.GotiniText(Me.TRu.Text)
-            Case 1
+            Case MCOMM.Ra2TextTab.Art
                 MCOMM.GotiniText(Me.Tar.Text)
-            Case 2
+            Case MCOMM.Ra2TextTab.Ai
                 MCOMM.GotiniText(Me.Tai.Text)
 
-            Case 3
+            Case MCOMM.Ra2TextTab.Ra2
                 MCOMM.GotiniText(Me.Tra.Text)
             Case Else
                 MCOMM.DbgOut(idx.ToString(), "信息")
@@ -210,7 +210,7 @@ Partial Public Class MainWindow
         ' changed or, once loading is complete, when none exists yet. Art and AI checks reuse
         ' whatever rules analyzer was built last, which may be Nothing.
         If Not ((Me.currulesana IsNot Nothing OrElse LoadComplete = False) AndAlso UpdateRequired = False) Then
-            If Me.curtab = 0 Then currulesana = New RulesAnalizer(Me.TRu.Text, Me.CompareText.IsChecked)
+            If Me.curtab = MCOMM.Ra2TextTab.Rules Then currulesana = New RulesAnalizer(Me.TRu.Text, Me.CompareText.IsChecked)
         End If
 
         ' Cleared after both rebuilds, so a change seen here is used once.
@@ -647,7 +647,7 @@ Partial Public Class MainWindow
                 Await InpAI.Reload(curana)
                 Me.InpAI.ViewList()
                 cktext = Me.Tai.Text
-                MCOMM.chkstate = "Tai"
+                MCOMM.chkstate = MCOMM.chkstate_ai
             ElseIf curtab = MCOMM.Ra2TextTab.Art Then
                 Await InpAr.Reload(curana)
                 Me.InpAr.ViewList()
@@ -664,7 +664,7 @@ Partial Public Class MainWindow
             Await InpRu.Reload(curana)
             Me.InpRu.ViewList()
             cktext = Me.TRu.Text
-            MCOMM.chkstate = "TRu"
+            MCOMM.chkstate = MCOMM.chkstate_rules
 
 
         End If
@@ -710,7 +710,7 @@ Partial Public Class MainWindow
         Dim cmp As Boolean = CompareText.IsChecked
         ' On the rules tab help uses the rules analyzer; elsewhere it uses the general analyzer of
         ' the current text.
-        Return Await Task.Run(Function() New HelpDataProvider().DeepAnalizeFormatUsage(tx, tx, If(curtab = 0, currulesana, curana), cmp).Trim())
+        Return Await Task.Run(Function() New HelpDataProvider().DeepAnalizeFormatUsage(tx, tx, If(curtab = MCOMM.Ra2TextTab.Rules, currulesana, curana), cmp).Trim())
     End Function
     Private Async Sub TXSPreviewMouseMove(sender As Object, e As MouseEventArgs) Handles TRu.PreviewMouseMove, Tar.PreviewMouseMove, Tai.PreviewMouseMove, Tra.PreviewMouseMove
         Dim tx As TextBox

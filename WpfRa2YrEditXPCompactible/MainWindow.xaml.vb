@@ -173,13 +173,13 @@ Class MainWindow
     Private Sub GetiniTextProc(idx As Integer)
         ' Index order is 0 rules, 1 art, 2 ai, 3 ra2. Any other index is only logged.
         Select Case idx
-            Case 0
+            Case MCOMM.Ra2TextTab.Rules
                 MCOMM.GotiniText(TRu.Text)
-            Case 1
+            Case MCOMM.Ra2TextTab.Art
                 MCOMM.GotiniText(Tar.Text)
-            Case 2
+            Case MCOMM.Ra2TextTab.Ai
                 MCOMM.GotiniText(Tai.Text)
-            Case 3
+            Case MCOMM.Ra2TextTab.Ra2
                 MCOMM.GotiniText(Tra.Text)
             Case Else
                 MCOMM.DbgOut(idx.ToString, "信息")
@@ -575,12 +575,12 @@ Class MainWindow
             InpRu.Reload(curana)
             InpRu.ViewList()
             tx = TRu.Text
-            MCOMM.chkstate = "TRu"
+            MCOMM.chkstate = MCOMM.chkstate_rules
         ElseIf curtab = MCOMM.Ra2TextTab.Ai Then
             InpAI.Reload(curana)
             InpAI.ViewList()
             tx = Tai.Text
-            MCOMM.chkstate = "Tai"
+            MCOMM.chkstate = MCOMM.chkstate_ai
         ElseIf curtab = MCOMM.Ra2TextTab.Art Then
             InpAr.Reload(curana)
             InpAr.ViewList()
