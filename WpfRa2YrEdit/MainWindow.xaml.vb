@@ -396,9 +396,7 @@ Partial Public Class MainWindow
         tb.Text = ""
 
         Dim P As New Thread(Sub()
-                                Dim sz As Integer = str.Length
-                                Dim bz As Integer = blocksize
-                                For i As Integer = 0 To sz Step bz
+                                For i As Integer = 0 To str.Length Step blocksize
                                     Dim start = i + 1
                                     Me.Dispatcher.BeginInvoke(Sub()
                                                                   tb.AppendText(Mid(str, start, blocksize))
@@ -521,7 +519,6 @@ Partial Public Class MainWindow
     End Sub
 
     Private Sub W8btn11_PreviewMouseDown() Handles W8btn11.PreviewMouseDown
-        Dim rcc As New Ra2IniClass(True, Me.TRu.Text)
         Me.Ctab(MCOMM.Ra2TextTab.Rules)
         CheckFile(New RulesAnalizer(Me.TRu.Text, CompareText.IsChecked))
     End Sub

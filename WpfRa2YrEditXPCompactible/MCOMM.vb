@@ -67,8 +67,7 @@ Public Module MCOMM
 
     Public Sub GotiniText(ByVal TextGet As String)
         ' The text length is reported through the debug output before the text itself is relayed.
-        Dim tLen As Int32 = TextGet.Length
-        MCOMM.DbgOut(tLen.ToString) '测试用！
+        MCOMM.DbgOut(TextGet.Length.ToString) '测试用！
 
         RaiseEvent EGotiniText(TextGet)
     End Sub

@@ -397,12 +397,10 @@ Class MainWindow
         ' The box is cleared before the worker starts, so the chunks build the text up from empty.
         tb.Text = ""
         Dim t As New Thread(Sub()
-                                Dim tlen = str.Length
-
                                 ' With blocksize 5000 and a 12000-char text, i runs 0, 5000, 10000
                                 ' and appends chars 1-5000, 5001-10000 and 10001-12000. An empty
                                 ' text still runs once and appends nothing.
-                                For i As Integer = 0 To tlen Step blocksize
+                                For i As Integer = 0 To str.Length Step blocksize
                                     ' Each chunk is appended through the dispatcher, so the UI
                                     ' thread never takes the whole text in one assignment.
                                     Dim start = i + 1
@@ -520,7 +518,6 @@ Class MainWindow
     End Sub
 
     Private Sub W8btn11_PreviewMouseDown() Handles W8btn11.PreviewMouseDown
-        Dim rat As New Ra2IniClass(True, TRu.Text)
         Ctab(MCOMM.Ra2TextTab.Rules)
         CheckFile(New RulesAnalizer(TRu.Text, CompareText.IsChecked))
     End Sub
@@ -647,7 +644,6 @@ Class MainWindow
     Private Sub TXSPreviewMouseMove(sender As Object, e As Input.MouseEventArgs) Handles Tra.PreviewMouseMove, Tai.PreviewMouseMove, Tar.PreviewMouseMove, TRu.PreviewMouseMove
         If Xj5checkbox2.IsChecked Then
             Dim tx As TextBox = sender
-            Dim t As String = tx.Text
             UpdateAnalysisCache()
             ' With snapToText False the index is -1 when the pointer is not over a character, and
             ' the tooltip closes.
@@ -676,11 +672,11 @@ Class MainWindow
                 Dim cmd As String
                 Select Case tx.Name
                     Case "TRu"
-                        cmd = DirectCast(New RulesHelpProvider(), IHelpProvider).GetHelpText(st1)
+                        cmd = New RulesHelpProvider().GetHelpText(st1)
                     Case "Tai"
-                        cmd = DirectCast(New AIHelpProvider(), IHelpProvider).GetHelpText(st1)
+                        cmd = New AIHelpProvider().GetHelpText(st1)
                     Case "Tar"
-                        cmd = DirectCast(New ArtHelpProvider(), IHelpProvider).GetHelpText(st1)
+                        cmd = New ArtHelpProvider().GetHelpText(st1)
                     Case Else
                         cmd = String.Empty
                 End Select
