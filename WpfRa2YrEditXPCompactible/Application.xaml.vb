@@ -7,7 +7,7 @@ Public Class Application
     ' 可以在此文件中进行处理
 
     ''' <summary>
-    ''' Builds a new AssemblyInfo on every read, as 003's Application does.
+    ''' Builds a new AssemblyInfo on every read, as WpfRa2YrEdit's Application does.
     ''' </summary>
     Friend ReadOnly Property Info As Microsoft.VisualBasic.ApplicationServices.AssemblyInfo
         Get
