@@ -386,7 +386,7 @@ Class MainWindow
             If pc = 4 Then IsHitTestVisible = True
             MCOMM.DbgOut("加载中,请稍候:" & OpenProject.FileName, "信息")
         Catch
-            MCOMM.DbgOut("无法加载工程:" & Err.Description & ",错误代码:" & CStr(Err.Number), "错误")
+            MCOMM.DbgOut("无法加载工程:" & Err.Description & ",错误代码:" & Err.Number, "错误")
             IsHitTestVisible = True
         End Try
     End Sub
@@ -458,7 +458,7 @@ Class MainWindow
             Next
             MCOMM.DbgOut("写入完成:" & OpenProject.FileName, "信息")
         Catch
-            MCOMM.DbgOut("无法加载工程:" & Err.Description & "错误代码:" & CStr(Err.Number), "错误")
+            MCOMM.DbgOut("无法加载工程:" & Err.Description & "错误代码:" & Err.Number, "错误")
         End Try
     End Sub
     Private Sub SaveAll() Handles Psave.PreviewMouseLeftButtonDown
